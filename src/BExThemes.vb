@@ -122,6 +122,8 @@ Public NotInheritable Class BExThemes
             ' Only the exact value "X" grants editing. Anything else, including a missing element,
             ' refuses it.
             psAuthorized = IIf(lSer.AUTHORIZED = "X", True, False)
+            ' The loaded themes replace those held, including any left by a load that failed partway.
+            psDic.Clear()
 
             If Not lSer.THEMES Is Nothing Then
                 For Each lThemeSer As BExDeSer_Theme In lSer.THEMES
@@ -182,10 +184,10 @@ Public NotInheritable Class BExThemes
             Dim lSer As BExDeSer_Themes = Serialize()
             Dim lXml As XmlSerializer = New XmlSerializer(lSer.GetType())
             ' iPath is prefixed as is, so it must end with a directory separator.
-            Dim lWriter As New StreamWriter(iPath & "BExThemesOffline.xml")
-            lXml.Serialize(lWriter, lSer)
-            lWriter.Flush()
-            lWriter.Close()
+            Using lWriter As New StreamWriter(iPath & "BExThemesOffline.xml")
+                lXml.Serialize(lWriter, lSer)
+                lWriter.Flush()
+            End Using
             Return True
         Catch ex As Exception
             Return False
