@@ -53,7 +53,7 @@ Public NotInheritable Class BExThemes
     Public Shared ReadOnly Property Themes As IEnumerable
         Get
             ' This is the live key collection. Adding or deleting while enumerating it throws.
-            Return CType(psDic.Keys, IEnumerable)
+            Return psDic.Keys
         End Get
     End Property
 
@@ -121,7 +121,7 @@ Public NotInheritable Class BExThemes
             psDefaultTheme = lSer.DEFAULTTHEME
             ' Only the exact value "X" grants editing. Anything else, including a missing element,
             ' refuses it.
-            psAuthorized = IIf(lSer.AUTHORIZED = "X", True, False)
+            psAuthorized = (lSer.AUTHORIZED = "X")
             ' The loaded themes replace those held, including any left by a load that failed partway.
             psDic.Clear()
 
