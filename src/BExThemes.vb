@@ -159,7 +159,7 @@ Public NotInheritable Class BExThemes
     Public Shared Sub SaveToBackend()
         Dim lParam As BExParameter = New BExParameter
         Dim lABAPErrorKey() As Byte = New Byte(0) {}
-        Dim lTxT As System.IO.StringWriter = New System.IO.StringWriter()
+        Dim lWriter As System.IO.StringWriter = New System.IO.StringWriter()
         Dim lResultString As String
         Dim returnMessage As RSR_XLS_RFC.BICS_PROV_T_MESSAGE = New RSR_XLS_RFC.BICS_PROV_T_MESSAGE
 
@@ -169,8 +169,8 @@ Public NotInheritable Class BExThemes
 
         Dim lSer As BExDeSer_Themes = Serialize()
         Dim lXml As XmlSerializer = New XmlSerializer(lSer.GetType())
-        lXml.Serialize(lTxT, lSer)
-        lResultString = lTxT.GetStringBuilder().ToString
+        lXml.Serialize(lWriter, lSer)
+        lResultString = lWriter.GetStringBuilder().ToString
 
         lParam.Add("APPLICATION", "THEMES")
         lParam.Add("CMD", "SET_THEMES")
